@@ -1,0 +1,74 @@
+Imports SolidWorks.Interop.sldworks
+
+''' <summary>
+''' Opens MultiConvertForm as Ckit.Main opens it once the licence check has passed, and answers
+''' the dialogs that a step shows.
+''' </summary>
+Module Window
+    Public ReadOnly ProgramFolder As String = DraneNor.My.MyProject.Application.Info.DirectoryPath
+    Public ReadOnly IniFile As String = Path.Combine(ProgramFolder, "SetDefault.ini")
+    Public ReadOnly LogFile As String = Path.Combine(ProgramFolder, "DraneNor.txt")
+
+    ''' <summary>What the message boxes that were answered said, in order.</summary>
+    Public ReadOnly Messages As New List(Of String)
+
+    ''' <summary>Connects to SOLIDWORKS as Ckit.Main does, then shows the window.</summary>
+    Public Function Open() As DraneNor.MultiConvertForm
+        DraneNor.Ckit.swApplication = CreateObject("SldWorks.Application")
+        Messages.Clear()
+        Dim form As New DraneNor.MultiConvertForm
+        form.Show()
+        Application.DoEvents()
+        Return form
+    End Function
+
+    Public Function Click(ByVal form As Form, ByVal button As String, ByVal ParamArray answers() As Action(Of Form)) As Form
+        Answer(answers)
+        CType(form.Controls(button), Button).PerformClick()
+        Application.DoEvents()
+        Return form
+    End Function
+
+    ''' <summary>
+    ''' Answers the dialogs that the next step shows, one answer each, in order. Message boxes'
+    ''' texts are kept in Messages.
+    ''' </summary>
+    Public Sub Answer(ByVal ParamArray answers() As Action(Of Form))
+        Dim waiting As New Queue(Of Action(Of Form))(answers)
+        Dim answered As New HashSet(Of Form)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick,
+            Sub()
+                For Each dialog As Form In Application.OpenForms.Cast(Of Form).ToList()
+                    Dim kind As String = dialog.GetType().Name
+                    If dialog.Visible AndAlso (kind = "DialogForm" OrElse kind = "MessageBoxForm") AndAlso answered.Add(dialog) Then
+                        If kind = "MessageBoxForm" Then Messages.Add(MessageText(dialog))
+                        Dim reply As Action(Of Form) = waiting.Dequeue()
+                        If waiting.Count = 0 Then timer.Stop()
+                        reply(dialog)
+                        Exit For
+                    End If
+                Next
+            End Sub
+        If waiting.Count > 0 Then timer.Start()
+    End Sub
+
+    ''' <summary>The text of Mono's message box, which it draws itself.</summary>
+    Private Function MessageText(ByVal box As Form) As String
+        Return box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box)
+    End Function
+
+    ''' <summary>Presses the dialog's button with this text.</summary>
+    Public Function Press(ByVal text As String) As Action(Of Form)
+        Return Sub(dialog) FindButton(dialog, text).PerformClick()
+    End Function
+
+    Private Function FindButton(ByVal control As Control, ByVal text As String) As Button
+        For Each child As Control In control.Controls
+            If TypeOf child Is Button AndAlso child.Text = text Then Return child
+            Dim found As Button = FindButton(child, text)
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+End Module
