@@ -172,7 +172,7 @@ Partial Public Class MultiConvertForm
             If SaveFileDialog1.FileName <> "" Then
                 strFileName = SaveFileDialog1.FileName
                 '    ''フォルダパスを取得
-                n = InStrRev(strFileName, "\")
+                n = InStrRev(strFileName, IO.Path.DirectorySeparatorChar)
                 '    ' フォルダパス
                 strPathName = Microsoft.VisualBasic.Left(strFileName, n - 1)
                 '    ''ファイル名を取得

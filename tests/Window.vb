@@ -58,6 +58,27 @@ Module Window
         Return box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box)
     End Function
 
+    ''' <summary>Types these paths into a file dialog's name box and presses Open or Save.</summary>
+    Public Function ChooseFile(ByVal ParamArray paths() As String) As Action(Of Form)
+        Return Sub(dialog)
+                   Dim nameBox As ComboBox = AllControls(dialog).OfType(Of ComboBox).First(Function(c) c.Focused)
+                   nameBox.Text = If(paths.Length = 1, paths(0), String.Join(" ", paths.Select(Function(p) """" & p & """")))
+                   Dim button As Button = If(FindButton(dialog, "Open"), FindButton(dialog, "Save"))
+                   button.PerformClick()
+               End Sub
+    End Function
+
+    Private Function AllControls(ByVal control As Control) As IEnumerable(Of Control)
+        Return control.Controls.Cast(Of Control).SelectMany(Function(c) AllControls(c).Concat({c}))
+    End Function
+
+    ''' <summary>Closes every window that a test left open.</summary>
+    Public Sub CloseAll()
+        For Each form As Form In Application.OpenForms.Cast(Of Form).ToList()
+            form.Dispose()
+        Next
+    End Sub
+
     ''' <summary>Presses the dialog's button with this text.</summary>
     Public Function Press(ByVal text As String) As Action(Of Form)
         Return Sub(dialog) FindButton(dialog, text).PerformClick()
@@ -70,5 +91,14 @@ Module Window
             If found IsNot Nothing Then Return found
         Next
         Return Nothing
+    End Function
+    Public Sub AddRow(ByVal form As DraneNor.MultiConvertForm, ByVal ParamArray columns() As String)
+        form.ListView1.Items.Add(New ListViewItem(columns))
+    End Sub
+
+    ''' <summary>Each row's columns, joined with "|".</summary>
+    Public Function RowTexts(ByVal form As DraneNor.MultiConvertForm) As String()
+        Return form.ListView1.Items.Cast(Of ListViewItem).
+            Select(Function(row) String.Join("|", row.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(c) c.Text))).ToArray()
     End Function
 End Module
