@@ -268,7 +268,7 @@ Partial Public Class MultiConvertForm
                     If NameIsForSolidWorksFile(System.IO.Path.GetFileName(strPathName)) = True Then
                         'フォルダパスを取得
                         Dim i As Integer
-                        i = InStrRev(strPathName, "\")
+                        i = InStrRev(strPathName, IO.Path.DirectorySeparatorChar)
                         ' フォルダパス
                         strFileName = Microsoft.VisualBasic.Left(strPathName, i - 1)
                         'ファイル名
@@ -536,7 +536,7 @@ Partial Public Class MultiConvertForm
             If NameIsForSolidWorksFile(System.IO.Path.GetFileName(strPathName)) = True Then
                 'フォルダパスを取得
                 Dim i As Integer
-                i = InStrRev(strPathName, "\")
+                i = InStrRev(strPathName, IO.Path.DirectorySeparatorChar)
                 ' フォルダパス
                 strFileName = Microsoft.VisualBasic.Left(strPathName, i - 1)
 
