@@ -243,7 +243,7 @@ Partial Public Class MultiConvertForm
         OpenFileDialog1.Title = "ファイルを開く"
         OpenFileDialog1.RestoreDirectory = True
 
-        Dim strDefaultFolder As String = ""
+        Dim strDefaultFolder As String = INISettings.GetIniString("ConvFile", "FileFol", My.Application.Info.DirectoryPath & "\SetDefault.ini")
         If Not strDefaultFolder = "" Then
             OpenFileDialog1.InitialDirectory = strDefaultFolder
         Else

@@ -24,7 +24,7 @@ Public Class RowsTests
     End Function
 
     <Fact>
-    Public Sub AddFilesMakesARowEachAndSkipsLockAndOtherFiles()
+    Public Sub AddFilesMakesARowEachSkipsOtherFilesAndRemembersTheFolder()
         Dim form = Open()
         Click(form, "Button1", ChooseFile(InFolder("a.sldprt"), InFolder("c.SldAsm"), InFolder("b.SLDDRW"),
                                           InFolder("~$a.sldprt"), InFolder("notes.txt")))
@@ -33,6 +33,9 @@ Public Class RowsTests
                       "c.SldAsm|" & folder & "|3　KB|アセンブリ|[3D] Parasolid",
                       "b.SLDDRW|" & folder & "|3　KB|図面|[2D] DXF"}, RowTexts(form))
         Assert.Equal(folder, DraneNor.INISettings.GetIniString("ConvFile", "FileFol", IniFile))
+
+        Click(form, "Button1", Press("Cancel"))
+        Assert.Equal(folder, form.OpenFileDialog1.InitialDirectory)
     End Sub
 
     <Fact>
