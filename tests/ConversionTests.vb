@@ -2,31 +2,22 @@ Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
 
 Public Class ConversionTests
-    Implements IDisposable
+    Inherits WindowTest
 
     Private Declare Function dup Lib "libc" (ByVal fd As Integer) As Integer
     Private Declare Function dup2 Lib "libc" (ByVal fd As Integer, ByVal fd2 As Integer) As Integer
     Private Declare Function close Lib "libc" (ByVal fd As Integer) As Integer
 
-    Private ReadOnly sources As String = Path.Combine(Path.GetTempPath(), "DraneNor sources")
-    Private ReadOnly output As String = Path.Combine(Path.GetTempPath(), "DraneNor output")
+    Private ReadOnly sources As String = EmptyFolder("DraneNor sources")
+    Private ReadOnly output As String = EmptyFolder("DraneNor output")
     Private ReadOnly form As DraneNor.MultiConvertForm
 
     Public Sub New()
-        For Each folder As String In {sources, output}
-            If Directory.Exists(folder) Then Directory.Delete(folder, True)
-            Directory.CreateDirectory(folder)
-        Next
-        File.Delete(LogFile)
         Document("a.sldprt", "SOLIDWORKS 2024")
         Document("c.sldasm", "SOLIDWORKS 2025", "ref a.sldprt")
         Document("b.slddrw", "SOLIDWORKS 2023", "ref c.sldasm")
         form = Open()
         form.FolderBrowserDialog1.SelectedPath = output
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        CloseAll()
     End Sub
 
     Private Sub Document(ByVal name As String, ByVal ParamArray lines() As String)

@@ -1,11 +1,9 @@
 Public Class RowsTests
-    Implements IDisposable
+    Inherits WindowTest
 
-    Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "DraneNor rows")
+    Private ReadOnly folder As String = EmptyFolder("DraneNor rows")
 
     Public Sub New()
-        File.Delete(IniFile)
-        If Directory.Exists(folder) Then Directory.Delete(folder, True)
         Directory.CreateDirectory(Path.Combine(folder, "b sub", "deeper"))
         Directory.CreateDirectory(Path.Combine(folder, "a sub"))
         For Each name As String In {"b.SLDDRW", "a.sldprt", "~$a.sldprt", "notes.txt", "c.SldAsm",
@@ -13,10 +11,6 @@ Public Class RowsTests
                                     Path.Combine("b sub", "deeper", "f.sldasm")}
             File.WriteAllBytes(Path.Combine(folder, name), New Byte(2999) {})
         Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        CloseAll()
     End Sub
 
     Private Function InFolder(ByVal ParamArray names() As String) As String

@@ -1,17 +1,7 @@
 Public Class SettingsTests
-    Implements IDisposable
+    Inherits WindowTest
 
-    Private ReadOnly lists As String = Path.Combine(Path.GetTempPath(), "DraneNor lists")
-
-    Public Sub New()
-        File.Delete(IniFile)
-        If Directory.Exists(lists) Then Directory.Delete(lists, True)
-        Directory.CreateDirectory(lists)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        CloseAll()
-    End Sub
+    Private ReadOnly lists As String = EmptyFolder("DraneNor lists")
 
     <Fact>
     Public Sub LoadChecksSubFoldersOnlyWhenTheSettingIsOne()

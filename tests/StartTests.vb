@@ -1,6 +1,8 @@
 Imports SolidWorks.Interop.sldworks
 
 Public Class StartTests
+    Inherits WindowTest
+
     <Fact>
     Public Sub StartConnectsThenStopsAtTheLicenceCheck()
         Answer(Press("OK"))

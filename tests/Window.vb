@@ -1,5 +1,3 @@
-Imports SolidWorks.Interop.sldworks
-
 ''' <summary>
 ''' Opens MultiConvertForm as Ckit.Main opens it once the licence check has passed, and answers
 ''' the dialogs that a step shows.
@@ -12,22 +10,23 @@ Module Window
     ''' <summary>What the message boxes that were answered said, in order.</summary>
     Public ReadOnly Messages As New List(Of String)
 
+    Private answering As Timer
+
     ''' <summary>Connects to SOLIDWORKS as Ckit.Main does, then shows the window.</summary>
     Public Function Open() As DraneNor.MultiConvertForm
         DraneNor.Ckit.swApplication = CreateObject("SldWorks.Application")
-        Messages.Clear()
         Dim form As New DraneNor.MultiConvertForm
         form.Show()
         Application.DoEvents()
         Return form
     End Function
 
-    Public Function Click(ByVal form As Form, ByVal button As String, ByVal ParamArray answers() As Action(Of Form)) As Form
+    ''' <summary>Clicks the window's button, answering the dialogs it shows.</summary>
+    Public Sub Click(ByVal form As Form, ByVal button As String, ByVal ParamArray answers() As Action(Of Form))
         Answer(answers)
         CType(form.Controls(button), Button).PerformClick()
         Application.DoEvents()
-        Return form
-    End Function
+    End Sub
 
     ''' <summary>
     ''' Answers the dialogs that the next step shows, one answer each, in order. Message boxes'
@@ -37,6 +36,7 @@ Module Window
         Dim waiting As New Queue(Of Action(Of Form))(answers)
         Dim answered As New HashSet(Of Form)
         Dim timer As New Timer With {.Interval = 50}
+        answering = timer
         AddHandler timer.Tick,
             Sub()
                 For Each dialog As Form In Application.OpenForms.Cast(Of Form).ToList()
@@ -72,8 +72,9 @@ Module Window
         Return control.Controls.Cast(Of Control).SelectMany(Function(c) AllControls(c).Concat({c}))
     End Function
 
-    ''' <summary>Closes every window that a test left open.</summary>
+    ''' <summary>Closes every window that a test left open, and answers no more dialogs.</summary>
     Public Sub CloseAll()
+        If answering IsNot Nothing Then answering.Dispose()
         For Each form As Form In Application.OpenForms.Cast(Of Form).ToList()
             form.Dispose()
         Next
@@ -92,6 +93,7 @@ Module Window
         Next
         Return Nothing
     End Function
+
     Public Sub AddRow(ByVal form As DraneNor.MultiConvertForm, ByVal ParamArray columns() As String)
         form.ListView1.Items.Add(New ListViewItem(columns))
     End Sub
@@ -102,3 +104,28 @@ Module Window
             Select(Function(row) String.Join("|", row.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(c) c.Text))).ToArray()
     End Function
 End Module
+
+''' <summary>
+''' Each test starts without SetDefault.ini or DraneNor.txt, and closes the windows it opened.
+''' </summary>
+Public MustInherit Class WindowTest
+    Implements IDisposable
+
+    Protected Sub New()
+        Messages.Clear()
+        File.Delete(IniFile)
+        File.Delete(LogFile)
+    End Sub
+
+    ''' <summary>An empty folder of this name in the temporary folder.</summary>
+    Protected Shared Function EmptyFolder(ByVal name As String) As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), name)
+        If Directory.Exists(folder) Then Directory.Delete(folder, True)
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CloseAll()
+    End Sub
+End Class
