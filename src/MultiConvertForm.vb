@@ -908,7 +908,7 @@ Graceful_exit:
                     For j = 0 To nCount - 1
                         ' Neither side has a trailing backslash, so equal folders compare
                         ' equal. GetDirectoryName drops it, and the folder column is cut with
-                        ' Left(path, i - 1) before the last "\". The comparison ignores case.
+                        ' Left(path, i - 1) before the last separator. The comparison ignores case.
                         If strListName(j).ToUpper() = strDocName.ToUpper() And strListPath(j).ToUpper() = strDocFolder.ToUpper() Then
                             ReDim Preserve strOpenNames(nOpen)
                             strOpenNames(nOpen) = strDocName
