@@ -1,4 +1,3 @@
-Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
 
 Public Class ConversionTests
@@ -38,7 +37,7 @@ Public Class ConversionTests
 
     ''' <summary>What native code wrote on standard output while the action ran.</summary>
     Private Function Stdout(ByVal action As Action) As String
-        Dim captured As String = Path.Combine(output, "stdout")
+        Dim captured As String = Path.GetTempFileName()
         Using capture As New FileStream(captured, FileMode.Create)
             Dim saved As Integer = dup(1)
             dup2(capture.SafeFileHandle.DangerousGetHandle().ToInt32(), 1)
@@ -49,7 +48,9 @@ Public Class ConversionTests
                 close(saved)
             End Try
         End Using
-        Return File.ReadAllText(captured)
+        Dim text As String = File.ReadAllText(captured)
+        File.Delete(captured)
+        Return text
     End Function
 
     <Fact>
@@ -59,7 +60,7 @@ Public Class ConversionTests
         List("b.slddrw", "[2D] TIFF")
         Dim shown As String = Stdout(Sub() Click(form, "Button5", Press("OK"), Press("Yes")))
 
-        Assert.Equal({"a.step", "b.tif", "c.easm"}, Directory.GetFiles(output).Select(Function(f) Path.GetFileName(f)).Where(Function(f) f <> "stdout").OrderBy(Function(f) f))
+        Assert.Equal({"a.step", "b.tif", "c.easm"}, Directory.GetFiles(output).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
         Assert.Equal({"source " & Path.Combine(sources, "b.slddrw"), "format .tif", "SOLIDWORKS 2023", "ref c.sldasm"},
                      File.ReadAllLines(Path.Combine(output, "b.tif")))
         Assert.Equal({"OK", "OK", "OK"}, Results())
@@ -124,7 +125,7 @@ Public Class ConversionTests
             List(name, "[3D] STEP")
         Next
         List("a.sldprt", "[3D] IGES")
-        AddRow(form, "nofolder", " ", "", "", "[2D] DXF")
+        AddRow(form, "nofolder", "", "", "", "[2D] DXF")
         File.Delete(Path.Combine(sources, "gone.sldprt"))
         Click(form, "Button5", Press("OK"), Press("No"))
 
