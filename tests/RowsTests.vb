@@ -4,11 +4,11 @@ Public Class RowsTests
     Private ReadOnly folder As String = EmptyFolder("DraneNor rows")
 
     Public Sub New()
-        Directory.CreateDirectory(Path.Combine(folder, "b sub", "deeper"))
-        Directory.CreateDirectory(Path.Combine(folder, "a sub"))
+        Directory.CreateDirectory(Path.Combine(folder, "a sub", "deeper"))
+        Directory.CreateDirectory(Path.Combine(folder, "b sub"))
         For Each name As String In {"b.SLDDRW", "a.sldprt", "~$a.sldprt", "notes.txt", "c.SldAsm",
                                     Path.Combine("a sub", "d.sldprt"), Path.Combine("b sub", "e.slddrw"),
-                                    Path.Combine("b sub", "deeper", "f.sldasm")}
+                                    Path.Combine("a sub", "deeper", "f.sldasm")}
             File.WriteAllBytes(Path.Combine(folder, name), New Byte(2999) {})
         Next
     End Sub
@@ -42,8 +42,8 @@ Public Class RowsTests
         form.ListView1.Items.Clear()
         form.CheckBox1.Checked = True
         Click(form, "Button2", Press("OK"))
-        Assert.Equal({"a.sldprt", "b.SLDDRW", "c.SldAsm", "d.sldprt", "e.slddrw", "f.sldasm"}, Names(form))
-        Assert.Equal(InFolder("b sub", "deeper") & "|3　KB|アセンブリ|[3D] Parasolid", RowTexts(form)(5).Split({"|"c}, 2)(1))
+        Assert.Equal({"a.sldprt", "b.SLDDRW", "c.SldAsm", "d.sldprt", "f.sldasm", "e.slddrw"}, Names(form))
+        Assert.Equal(InFolder("a sub", "deeper") & "|3　KB|アセンブリ|[3D] Parasolid", RowTexts(form)(4).Split({"|"c}, 2)(1))
     End Sub
 
     <Fact>
