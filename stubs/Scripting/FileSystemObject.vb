@@ -55,15 +55,9 @@ Public Class Folder
 End Class
 
 Public Class File
-    Private ReadOnly fileName As String
-
-    Friend Sub New(ByVal fileName As String)
-        Me.fileName = fileName
-    End Sub
-
     Public ReadOnly Property Name As String
-        Get
-            Return fileName
-        End Get
-    End Property
+
+    Friend Sub New(ByVal name As String)
+        Me.Name = name
+    End Sub
 End Class

@@ -217,7 +217,7 @@ Namespace SolidWorks.Interop.sldworks
             Dim format As String = Path.GetExtension(fullName).ToLowerInvariant()
             Errors = 0
             Warnings = 0
-            If format = "" OrElse Not formats.Contains(" " & format & " ") Then
+            If Not formats.Contains(" " & format & " ") Then
                 Errors = SaveFormatError
                 Return False
             End If
