@@ -688,6 +688,8 @@ Partial Public Class MultiConvertForm
         'フォルダ内、ファイルの存在を確認
         For i = 0 To ListView1.Items.Count - 1
 
+            ' A row without a folder is not converted (message 20), so it has no output to check.
+            If Trim(ListView1.Items(i).SubItems(1).Text) = "" Then Continue For
             TmpSldName = ListView1.Items(i).Text        '図面名
 
             strConvertFileName = GetExtensionByFileType(ListView1.Items(i).SubItems(4).Text, TmpSldName)
@@ -695,7 +697,10 @@ Partial Public Class MultiConvertForm
             If FileCheck(TmpSldName, strConvertFileName, strFol) = False Then
                 Exit Sub
             End If
-            Exit For
+            ' Rows are checked until the first same-name output, whose Yes covers the rest.
+            If Dir(strFol & "\" & Microsoft.VisualBasic.Left(TmpSldName, InStrRev(TmpSldName, ".") - 1) & strConvertFileName, FileAttribute.Normal) <> "" Then
+                Exit For
+            End If
         Next
         ''前回の変換結果をクリア
         For i = 0 To ListView1.Items.Count - 1

@@ -92,6 +92,7 @@ Public Class ConversionTests
 
     <Fact>
     Public Sub AnExistingOutputIsOverwrittenOnlyWhenAllowed()
+        List("b.slddrw", "[2D] DXF")
         List("a.sldprt", "[3D] STEP")
         Dim existing As String = Path.Combine(output, "a.step")
         File.WriteAllText(existing, "old")
@@ -99,9 +100,13 @@ Public Class ConversionTests
         Assert.Equal({"変換先に同名ファイルが存在します。全て上書きしますか？", "変換を中止しました。"}, Messages)
         Assert.Equal("old", File.ReadAllText(existing))
 
+        ' One Yes covers both rows' outputs.
+        File.WriteAllText(Path.Combine(output, "b.dxf"), "old")
+        Messages.Clear()
         Click(form, "Button5", Press("OK"), Press("Yes"), Press("No"))
         Assert.StartsWith("source ", File.ReadAllText(existing))
-        Assert.Equal({"OK"}, Results())
+        Assert.Equal({"OK", "OK"}, Results())
+        Assert.Equal(2, Messages.Count)
     End Sub
 
     <Fact>
