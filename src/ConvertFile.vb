@@ -36,6 +36,7 @@ Module ConvertFile
         Dim Errors As Integer
         Dim Warns As Integer
         Dim ret As Boolean
+        Dim IsOpen As Boolean
         ' Any runtime error from here on shows a message box and returns 3 instead of propagating.
         On Error GoTo ERR_INPUT
 
@@ -59,7 +60,7 @@ Module ConvertFile
                 'OPEN
                 Dim iSheetCount As Integer
                 swDoc = Ckit.swApplication.OpenDoc6(FName, swDocumentTypes_e.swDocDRAWING, swOpenDocOptions_e.swOpenDocOptions_Silent Or swOpenDocOptions_e.swOpenDocOptions_LoadModel, "", Errors, Warns)
-                Dim IsOpen As Boolean = True
+                IsOpen = True
                 If swDoc Is Nothing Then
                     wrErr = "! " & CFName & "　;" & ErrMsg.ErrCall(OpErr.ER_OPEN, False)
                 Else
@@ -281,12 +282,14 @@ Module ConvertFile
                                     expPDF = Ckit.swApplication.GetExportFileData(swExportDataFileType_e.swExportPdfData)
                                     Dim n1 As Integer
                                     For n1 = 0 To iSheetCount - 1
-                                        ' From here on, runtime errors continue at the next
+                                        ' Inside this loop, runtime errors continue at the next
                                         ' statement instead of reaching ERR_INPUT, so a failing
-                                        ' sheet is caught only by the ret check.
+                                        ' sheet is caught only by the ret check, which is
+                                        ' cleared before each save.
                                         On Error Resume Next
                                         swApi(0) = names(n1)
                                         ret = expPDF.SetSheets(swExportDataSheetsToExport_e.swExportData_ExportSpecifiedSheets, swApi)
+                                        ret = False
                                         ret = swDoc.Extension.SaveAs(CDName & Format(n1, "00") & "_" & OutFile, swSaveAsVersion_e.swSaveAsCurrentVersion, 0, expPDF, Errors, Warns)
                                         If ret Then
                                             PrintLine(FileNo, Format(n1, "00") & "_" & OutFile & "　;OK")
@@ -299,6 +302,7 @@ Module ConvertFile
                                             fRes = False
                                         End If
                                     Next
+                                    On Error GoTo ERR_INPUT
                                 Else
                                     ret = swDoc.SaveAs4(CDName & OutFile, swSaveAsVersion_e.swSaveAsStandardDrawing, swSaveAsOptions_e.swSaveAsOptions_Silent, Errors, Warns)
                                 End If
@@ -327,7 +331,7 @@ Module ConvertFile
                     'CLOSE
                     If IsOpen Then
                         Ckit.swApplication.CloseDoc(FName)
-                    ElseIf g_LayerDel Then
+                    ElseIf g_LayerDel And (Dstyle = ".dxf" Or Dstyle = ".dwg") Then
                         ' Closing and reopening brings the user's document back without the
                         ' deleted layers. Its edits were saved before the deletion.
                         Ckit.swApplication.CloseDoc(FName)
@@ -345,8 +349,8 @@ _Make_PDF:
         swDoc = Nothing
         Return (0)
 
-' The cursor is reset and the error is shown once. The caller sees 3, which is distinct from an
-' ordinary conversion failure.
+' The cursor is reset, the error is shown once and a document this call opened is closed. The
+' caller sees 3, which is distinct from an ordinary conversion failure.
 ERR_INPUT:          '異常終了処理
         Dim Message As String
         Dim Title As String
@@ -360,6 +364,9 @@ ERR_INPUT:          '異常終了処理
             Style = vbExclamation + vbOKOnly
             MsgBox(Message, Style, Title)
             Err.Clear()
+        End If
+        If IsOpen And Not swDoc Is Nothing Then
+            Ckit.swApplication.CloseDoc(FName)
         End If
         swDoc = Nothing
         Return (3)
@@ -471,11 +478,11 @@ ERR_INPUT:          '異常終了処理
                             fRes = False
                         End If
                     Else
-                        ' Every other extension, including .dxf and .dwg, goes here. Layer
-                        ' deletion therefore also applies to parts and assemblies.
+                        ' Every other extension, including .dxf and .dwg, goes here. Only a
+                        ' drawing has layers to delete.
                         OutFile = stname & Dstyle
                         'その他
-                        If g_LayerDel Then
+                        If g_LayerDel And swDoc.GetType = swDocumentTypes_e.swDocDRAWING Then
                             If IsOpen = False Then
                                 If swDoc.GetSaveFlag Then
                                     swDoc.Save2(True)
@@ -513,7 +520,7 @@ ERR_INPUT:          '異常終了処理
                     'CLOSE
                     If IsOpen Then
                         Ckit.swApplication.CloseDoc(FName)
-                    ElseIf g_LayerDel Then
+                    ElseIf g_LayerDel And swDoc.GetType = swDocumentTypes_e.swDocDRAWING And Dstyle <> ".tif" And Dstyle <> ".edrw" And Dstyle <> ".pdf" Then
                         Ckit.swApplication.CloseDoc(FName)
                         swDoc = Ckit.swApplication.OpenDoc6(FName, swDocumentTypes_e.swDocDRAWING, swOpenDocOptions_e.swOpenDocOptions_Silent Or swOpenDocOptions_e.swOpenDocOptions_LoadModel, "", Errors, Warns)
                     End If

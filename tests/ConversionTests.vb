@@ -1,3 +1,4 @@
+Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
 
 Public Class ConversionTests
@@ -107,6 +108,30 @@ Public Class ConversionTests
         Assert.StartsWith("source ", File.ReadAllText(existing))
         Assert.Equal({"OK", "OK"}, Results())
         Assert.Equal(2, Messages.Count)
+    End Sub
+
+    <Fact>
+    Public Sub LayerDeletionLeavesPartsAndDocumentsTheUserHasOpenAsTheyWere()
+        List("a.sldprt", "[3D] Parasolid")
+        List("b.slddrw", "[2D] PDF")
+        File.WriteAllText(Path.Combine(output, "a.x_t"), "old")
+        Dim solidWorks As SldWorks = DraneNor.Ckit.swApplication
+        Dim opened As Object() = Nothing
+        ' The user opens both files while the overwrite prompt waits.
+        Dim openThenYes As Action(Of Form) =
+            Sub(dialog)
+                opened = {solidWorks.OpenDoc6(Path.Combine(sources, "a.sldprt"), swDocumentTypes_e.swDocPART, 0, "", 0, 0),
+                          solidWorks.OpenDoc6(Path.Combine(sources, "b.slddrw"), swDocumentTypes_e.swDocDRAWING, 0, "", 0, 0)}
+                Press("Yes")(dialog)
+            End Sub
+        DraneNor.ConvertFile.g_LayerDel = True
+        Try
+            Click(form, "Button5", Press("OK"), openThenYes, Press("No"))
+        Finally
+            DraneNor.ConvertFile.g_LayerDel = False
+        End Try
+        Assert.Equal({"OK", "OK"}, Results())
+        Assert.Equal(opened, solidWorks.GetDocuments())
     End Sub
 
     <Fact>
