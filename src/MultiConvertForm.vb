@@ -762,6 +762,8 @@ Partial Public Class MultiConvertForm
                 Else
                     StrFilefull = StrSldPath & StrSldName
                 End If
+                ' A call that raises an error leaves nRet at 0, so its row is NG and not the last row's result.
+                nRet = 0
                 nRet = ConvertFile.ChangeFileFormat(StrFilefull, strFol & "\", StrSldName, strConvertFileName)
             End If
 

@@ -135,6 +135,18 @@ Public Class ConversionTests
     End Sub
 
     <Fact>
+    Public Sub AnOutputThatCannotBeReplacedLeavesItsRowNg()
+        List("a.sldprt", "[3D] STEP")
+        List("b.slddrw", "[2D] TIFF")
+        Dim existing As String = Path.Combine(output, "b.tif")
+        File.WriteAllText(existing, "old")
+        File.SetAttributes(existing, FileAttributes.ReadOnly)
+        Click(form, "Button5", Press("OK"), Press("Yes"), Press("No"))
+        Assert.Equal({"OK", "NG"}, Results())
+        Assert.Equal("old", File.ReadAllText(existing))
+    End Sub
+
+    <Fact>
     Public Sub AListedFileOpenInSolidWorksStopsTheRun()
         List("a.sldprt", "[3D] STEP")
         List("b.slddrw", "[2D] DXF")

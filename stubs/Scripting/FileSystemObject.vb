@@ -17,7 +17,9 @@ Public Class FileSystemObject
         Return New Folder(info)
     End Function
 
+    ''' <summary>Without a force argument, a read-only file is refused, as the Scripting Runtime refuses it.</summary>
     Public Sub DeleteFile(ByVal FileSpec As String)
+        If IO.File.GetAttributes(FilePath(FileSpec)).HasFlag(FileAttributes.ReadOnly) Then Throw New UnauthorizedAccessException(FileSpec)
         IO.File.Delete(FilePath(FileSpec))
     End Sub
 
