@@ -37,6 +37,7 @@ Module ConvertFile
         Dim Warns As Integer
         Dim ret As Boolean
         Dim IsOpen As Boolean
+        Dim IsLayerDel As Boolean
         ' Any runtime error from here on shows a message box and returns 3 instead of propagating.
         On Error GoTo ERR_INPUT
 
@@ -206,6 +207,7 @@ Module ConvertFile
                             ' Layer deletion changes the open document itself, so the close step
                             ' below must not save it.
                             If g_LayerDel Then
+                                IsLayerDel = True
                                 If IsOpen = False Then
                                     ' Pending edits in a document the user already had open are
                                     ' saved before any layer is deleted, so they survive the close
@@ -331,7 +333,7 @@ Module ConvertFile
                     'CLOSE
                     If IsOpen Then
                         Ckit.swApplication.CloseDoc(FName)
-                    ElseIf g_LayerDel And (Dstyle = ".dxf" Or Dstyle = ".dwg") Then
+                    ElseIf IsLayerDel Then
                         ' Closing and reopening brings the user's document back without the
                         ' deleted layers. Its edits were saved before the deletion.
                         Ckit.swApplication.CloseDoc(FName)
@@ -410,6 +412,7 @@ ERR_INPUT:          '異常終了処理
                     swDoc = Ckit.swApplication.OpenDoc6(FName, swDocumentTypes_e.swDocDRAWING, swOpenDocOptions_e.swOpenDocOptions_Silent Or swOpenDocOptions_e.swOpenDocOptions_LoadModel, "", Errors, Warns)
                 End If
                 Dim IsOpen As Boolean = True
+                Dim IsLayerDel As Boolean
                 If swDoc Is Nothing Then
                     wrErr = "! " & CFName & "　;" & ErrMsg.ErrCall(OpErr.ER_OPEN, False)
                 Else
@@ -483,6 +486,7 @@ ERR_INPUT:          '異常終了処理
                         OutFile = stname & Dstyle
                         'その他
                         If g_LayerDel And swDoc.GetType = swDocumentTypes_e.swDocDRAWING Then
+                            IsLayerDel = True
                             If IsOpen = False Then
                                 If swDoc.GetSaveFlag Then
                                     swDoc.Save2(True)
@@ -520,7 +524,7 @@ ERR_INPUT:          '異常終了処理
                     'CLOSE
                     If IsOpen Then
                         Ckit.swApplication.CloseDoc(FName)
-                    ElseIf g_LayerDel And swDoc.GetType = swDocumentTypes_e.swDocDRAWING And Dstyle <> ".tif" And Dstyle <> ".edrw" And Dstyle <> ".pdf" Then
+                    ElseIf IsLayerDel Then
                         Ckit.swApplication.CloseDoc(FName)
                         swDoc = Ckit.swApplication.OpenDoc6(FName, swDocumentTypes_e.swDocDRAWING, swOpenDocOptions_e.swOpenDocOptions_Silent Or swOpenDocOptions_e.swOpenDocOptions_LoadModel, "", Errors, Warns)
                     End If
