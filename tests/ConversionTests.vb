@@ -28,6 +28,13 @@ Public Class ConversionTests
         AddRow(form, name, sources, "1　KB", "", format)
     End Sub
 
+    ''' <summary>An output file from an earlier run, holding "old".</summary>
+    Private Function OldOutput(ByVal name As String) As String
+        Dim existing As String = Path.Combine(output, name)
+        File.WriteAllText(existing, "old")
+        Return existing
+    End Function
+
     Private Function Results() As String()
         Return form.ListView1.Items.Cast(Of ListViewItem).Select(Function(row) row.SubItems(5).Text).ToArray()
     End Function
@@ -95,14 +102,13 @@ Public Class ConversionTests
     Public Sub AnExistingOutputIsOverwrittenOnlyWhenAllowed()
         List("b.slddrw", "[2D] DXF")
         List("a.sldprt", "[3D] STEP")
-        Dim existing As String = Path.Combine(output, "a.step")
-        File.WriteAllText(existing, "old")
+        Dim existing As String = OldOutput("a.step")
         Click(form, "Button5", Press("OK"), Press("No"), Press("OK"))
         Assert.Equal({"変換先に同名ファイルが存在します。全て上書きしますか？", "変換を中止しました。"}, Messages)
         Assert.Equal("old", File.ReadAllText(existing))
 
         ' One Yes covers both rows' outputs.
-        File.WriteAllText(Path.Combine(output, "b.dxf"), "old")
+        OldOutput("b.dxf")
         Messages.Clear()
         Click(form, "Button5", Press("OK"), Press("Yes"), Press("No"))
         Assert.StartsWith("source ", File.ReadAllText(existing))
@@ -114,7 +120,7 @@ Public Class ConversionTests
     Public Sub LayerDeletionLeavesPartsAndDocumentsTheUserHasOpenAsTheyWere()
         List("a.sldprt", "[3D] Parasolid")
         List("b.slddrw", "[2D] PDF")
-        File.WriteAllText(Path.Combine(output, "a.x_t"), "old")
+        OldOutput("a.x_t")
         Dim solidWorks As SldWorks = DraneNor.Ckit.swApplication
         Dim opened As Object() = Nothing
         ' The user opens both files while the overwrite prompt waits.
@@ -138,8 +144,7 @@ Public Class ConversionTests
     Public Sub AnOutputThatCannotBeReplacedLeavesItsRowNg()
         List("a.sldprt", "[3D] STEP")
         List("b.slddrw", "[2D] TIFF")
-        Dim existing As String = Path.Combine(output, "b.tif")
-        File.WriteAllText(existing, "old")
+        Dim existing As String = OldOutput("b.tif")
         File.SetAttributes(existing, FileAttributes.ReadOnly)
         Click(form, "Button5", Press("OK"), Press("Yes"), Press("No"))
         Assert.Equal({"OK", "NG"}, Results())
