@@ -297,19 +297,19 @@ Partial Public Class MultiConvertForm
                         Dim strNewConvertType As String
 
                         ' ListView1_SelectedIndexChanged compares against the kind strings set
-                        ' here. The default format is INISettings.ChangeType(7) for parts and
-                        ' assemblies and ChangeType(0) for drawings.
+                        ' here. The default format is ChangeTypeIni_3d for parts and assemblies
+                        ' and ChangeTypeIni_2d for drawings.
                         If UCase$(System.IO.Path.GetExtension(strPathName)) = ".SLDPRT" Then
                             strFileKind = "部品"
-                            strNewConvertType = INISettings.ChangeType(7).typeName
+                            strNewConvertType = INISettings.ChangeType(ChangeTypeIni_3d).typeName
                         Else
                             If UCase$(System.IO.Path.GetExtension(strPathName)) = ".SLDASM" Then
                                 strFileKind = "アセンブリ"
-                                strNewConvertType = INISettings.ChangeType(7).typeName
+                                strNewConvertType = INISettings.ChangeType(ChangeTypeIni_3d).typeName
                             Else
                                 If UCase$(System.IO.Path.GetExtension(strPathName)) = ".SLDDRW" Then
                                     strFileKind = "図面"
-                                    strNewConvertType = INISettings.ChangeType(0).typeName
+                                    strNewConvertType = INISettings.ChangeType(ChangeTypeIni_2d).typeName
                                 End If
                             End If
                         End If
@@ -445,15 +445,15 @@ Partial Public Class MultiConvertForm
 
                 If UCase$(System.IO.Path.GetExtension(myItem.name)) = ".SLDPRT" Then
                     strFileKind = "部品"
-                    strNewConvertType = INISettings.ChangeType(7).typeName
+                    strNewConvertType = INISettings.ChangeType(ChangeTypeIni_3d).typeName
                 Else
                     If UCase$(System.IO.Path.GetExtension(myItem.name)) = ".SLDASM" Then
                         strFileKind = "アセンブリ"
-                        strNewConvertType = INISettings.ChangeType(7).typeName
+                        strNewConvertType = INISettings.ChangeType(ChangeTypeIni_3d).typeName
                     Else
                         If UCase$(System.IO.Path.GetExtension(myItem.name)) = ".SLDDRW" Then
                             strFileKind = "図面"
-                            strNewConvertType = INISettings.ChangeType(0).typeName
+                            strNewConvertType = INISettings.ChangeType(ChangeTypeIni_2d).typeName
                         End If
                     End If
                 End If
@@ -567,15 +567,15 @@ Partial Public Class MultiConvertForm
 
                 If UCase$(System.IO.Path.GetExtension(strPathName)) = ".SLDPRT" Then
                     strFileKind = "部品"
-                    strNewConvertType = INISettings.ChangeType(7).typeName
+                    strNewConvertType = INISettings.ChangeType(ChangeTypeIni_3d).typeName
                 Else
                     If UCase$(System.IO.Path.GetExtension(strPathName)) = ".SLDASM" Then
                         strFileKind = "アセンブリ"
-                        strNewConvertType = INISettings.ChangeType(7).typeName
+                        strNewConvertType = INISettings.ChangeType(ChangeTypeIni_3d).typeName
                     Else
                         If UCase$(System.IO.Path.GetExtension(strPathName)) = ".SLDDRW" Then
                             strFileKind = "図面"
-                            strNewConvertType = INISettings.ChangeType(0).typeName
+                            strNewConvertType = INISettings.ChangeType(ChangeTypeIni_2d).typeName
                         End If
                     End If
                 End If
