@@ -25,7 +25,7 @@ Partial Public Class MultiConvertForm
         End If
 
         ' Saved as "1" or "0". The Load handler checks only for "1".
-        INISettings.WriteValueString("FormSetting", "SubFolder", ChkSubFol, My.Application.Info.DirectoryPath & "\SetDefault.ini")
+        INISettings.WriteValueString(INISettings.INI_Setting_Section, INISettings.INI_Setting_Folder, ChkSubFol, My.Application.Info.DirectoryPath & "\" & INISettings.INI_FileName)
 
         Me.Close()
 
@@ -48,7 +48,7 @@ Partial Public Class MultiConvertForm
         ListView1.Sorting = SortOrder.None
 
         ''前回開いていたフォルダ
-        iniString = INISettings.GetIniString("SetList", "ListPath", My.Application.Info.DirectoryPath & "\SetDefault.ini")
+        iniString = INISettings.GetIniString(INISettings.INI_SetList_Section, INISettings.INI_SetList_Path, My.Application.Info.DirectoryPath & "\" & INISettings.INI_FileName)
         OpenFileDialog1.Filter = "図面リスト(*.lmc) |*.lmc"
         OpenFileDialog1.FileName = ""
         OpenFileDialog1.FilterIndex = 1
@@ -153,7 +153,7 @@ Partial Public Class MultiConvertForm
         Dim strFileName As String
         Dim n As Integer
 
-        strPathName = INISettings.GetIniString("SetList", "ListPath", My.Application.Info.DirectoryPath & "\SetDefault.ini")
+        strPathName = INISettings.GetIniString(INISettings.INI_SetList_Section, INISettings.INI_SetList_Path, My.Application.Info.DirectoryPath & "\" & INISettings.INI_FileName)
 
         If strPathName <> "" Then
             SaveFileDialog1.InitialDirectory = strPathName
@@ -197,7 +197,7 @@ Partial Public Class MultiConvertForm
                     Next
                     sw.Close()
                     ''最後に使用したフォルダを保存
-                    INISettings.WriteValueString("SetList", "ListPath", strPathName, My.Application.Info.DirectoryPath & "\SetDefault.ini")
+                    INISettings.WriteValueString(INISettings.INI_SetList_Section, INISettings.INI_SetList_Path, strPathName, My.Application.Info.DirectoryPath & "\" & INISettings.INI_FileName)
                 Catch ex2 As IO.IOException
                     MsgBox("ファイルの保存に失敗しました。", MsgBoxStyle.Critical, "連続変換ツール")
                 End Try
@@ -243,7 +243,7 @@ Partial Public Class MultiConvertForm
         OpenFileDialog1.Title = "ファイルを開く"
         OpenFileDialog1.RestoreDirectory = True
 
-        Dim strDefaultFolder As String = INISettings.GetIniString("ConvFile", "FileFol", My.Application.Info.DirectoryPath & "\SetDefault.ini")
+        Dim strDefaultFolder As String = INISettings.GetIniString(INISettings.INI_CvFile_Section, INISettings.INI_CvFile_Path, My.Application.Info.DirectoryPath & "\" & INISettings.INI_FileName)
         If Not strDefaultFolder = "" Then
             OpenFileDialog1.InitialDirectory = strDefaultFolder
         Else
@@ -335,7 +335,7 @@ Partial Public Class MultiConvertForm
                 ' Holds the folder of the last accepted file. It stays "" and nothing is
                 ' written when no file passed the check.
                 If strFileName <> "" Then
-                    INISettings.WriteValueString("ConvFile", "FileFol", strFileName, My.Application.Info.DirectoryPath & "\SetDefault.ini")
+                    INISettings.WriteValueString(INISettings.INI_CvFile_Section, INISettings.INI_CvFile_Path, strFileName, My.Application.Info.DirectoryPath & "\" & INISettings.INI_FileName)
                 End If
             End If
         End If
@@ -636,7 +636,7 @@ Partial Public Class MultiConvertForm
         ' Opening with append False empties the previous log. If another process holds the
         ' file, the constructor fails, On Error Resume Next leaves sw as Nothing, and the
         ' check below stops the run.
-        sw = New IO.StreamWriter(My.Application.Info.DirectoryPath & "\DraneNor.txt", False, New System.Text.UTF8Encoding(False))
+        sw = New IO.StreamWriter(My.Application.Info.DirectoryPath & "\" & INISettings.LogFileN, False, New System.Text.UTF8Encoding(False))
 
         If sw Is Nothing Then
             MsgBox("ログファイルが開かれているため実行できません。", MsgBoxStyle.Critical, "連続変換ツール")
@@ -721,7 +721,7 @@ Partial Public Class MultiConvertForm
         ' through it.
         ConvertFile.FileNo = FreeFile()
         ''ログをオープン
-        FileOpen(ConvertFile.FileNo, My.Application.Info.DirectoryPath & "\DraneNor.txt", OpenMode.Output)
+        FileOpen(ConvertFile.FileNo, My.Application.Info.DirectoryPath & "\" & INISettings.LogFileN, OpenMode.Output)
 
         ''ログ書込み 開始時間
         PrintLine(ConvertFile.FileNo, StartTime & "　" & "変換開始")
@@ -803,7 +803,7 @@ Partial Public Class MultiConvertForm
             result = MsgBox("変換正常終了" & vbCr & "変換ログを表示しますか？", MsgBoxStyle.Information + MsgBoxStyle.YesNo, "連続変換ツール")
         End If
         If (result = MsgBoxResult.Yes) Then
-            INISettings.ShellExecute(0, "open", My.Application.Info.DirectoryPath & "\DraneNor.txt",
+            INISettings.ShellExecute(0, "open", My.Application.Info.DirectoryPath & "\" & INISettings.LogFileN,
                                  "", "", 5)
         End If
         T_Msg.Visible = False
@@ -984,8 +984,8 @@ Graceful_exit:
         ' Runs on load, before any row is added with a default format from
         ' INISettings.ChangeType.
         INISettings.SetChangeType()
-        If INISettings.GetIniString("FormSetting", "SubFolder", _
-                          My.Application.Info.DirectoryPath & "\SetDefault.ini") = "1" Then
+        If INISettings.GetIniString(INISettings.INI_Setting_Section, INISettings.INI_Setting_Folder, _
+                          My.Application.Info.DirectoryPath & "\" & INISettings.INI_FileName) = "1" Then
             CheckBox1.Checked = True
         End If
     End Sub
