@@ -32,7 +32,7 @@ Module ConvertFile
                       ByVal Dstyle As String) As Integer
         Dim iRetVal As Integer
         Dim wrErr As String = ""
-        Dim swApi(0) As String
+        Dim exportSheets(0) As String
         Dim Errors As Integer
         Dim Warns As Integer
         Dim ret As Boolean
@@ -94,7 +94,7 @@ Module ConvertFile
                     Dim stname As String
                     Dim CompFile As String
                     Dim OutFile As String
-                    Dim DestFile As String
+                    Dim TimeStamp As String
                     ' CFName must contain a dot. With none, pos is 0, Left$ gets -1 and raises an
                     ' error. Example: "A.SLDDRW" gives stname "A".
                     pos = InStrRev(CFName, ".")
@@ -131,8 +131,8 @@ Module ConvertFile
                             ' The save goes to a timestamped temporary name, and any existing
                             ' output is deleted only after that save succeeds. The day has no
                             ' leading zero, so the name length varies.
-                            DestFile = Format(Now, "yyyyMMdHHmmss")
-                            CompFile = stname & DestFile & Dstyle
+                            TimeStamp = Format(Now, "yyyyMMdHHmmss")
+                            CompFile = stname & TimeStamp & Dstyle
                             'PDF
                             OutFile = stname & Dstyle
                             ret = swDoc.SaveAs4(CDName & CompFile, swSaveAsVersion_e.swSaveAsCurrentVersion, swSaveAsOptions_e.swSaveAsOptions_Silent, Errors, Warns)
@@ -178,8 +178,8 @@ Module ConvertFile
                                     ok = Ckit.swApplication.SetUserPreferenceDoubleValue(9, SheetProp(5))
                                 End If
                                 swSheet = Nothing
-                                DestFile = Format(Now, "yyyyMMdHHmmss")
-                                CompFile = stname & DestFile & Dstyle
+                                TimeStamp = Format(Now, "yyyyMMdHHmmss")
+                                CompFile = stname & TimeStamp & Dstyle
                                 'PDF
                                 OutFile = Format(intm, "00") & "_" & stname & Dstyle
 
@@ -269,8 +269,8 @@ Module ConvertFile
                                 expPDF = Ckit.swApplication.GetExportFileData(swExportDataFileType_e.swExportPdfData)
                                 Dim swSheet As SolidWorks.Interop.sldworks.Sheet
                                 swSheet = swDraw.GetCurrentSheet
-                                swApi(0) = swSheet.GetName
-                                ret = expPDF.SetSheets(swExportDataSheetsToExport_e.swExportData_ExportSpecifiedSheets, swApi)
+                                exportSheets(0) = swSheet.GetName
+                                ret = expPDF.SetSheets(swExportDataSheetsToExport_e.swExportData_ExportSpecifiedSheets, exportSheets)
                                 ret = swDoc.Extension.SaveAs(CDName & OutFile, swSaveAsVersion_e.swSaveAsCurrentVersion, 0, expPDF, Errors, Warns)
                             ElseIf g_Multi = 1 Then
                                 ret = swDoc.SaveAs4(CDName & OutFile, swSaveAsVersion_e.swSaveAsStandardDrawing, swSaveAsOptions_e.swSaveAsOptions_Silent, Errors, Warns)
@@ -289,8 +289,8 @@ Module ConvertFile
                                         ' sheet is caught only by the ret check, which is
                                         ' cleared before each save.
                                         On Error Resume Next
-                                        swApi(0) = names(n1)
-                                        ret = expPDF.SetSheets(swExportDataSheetsToExport_e.swExportData_ExportSpecifiedSheets, swApi)
+                                        exportSheets(0) = names(n1)
+                                        ret = expPDF.SetSheets(swExportDataSheetsToExport_e.swExportData_ExportSpecifiedSheets, exportSheets)
                                         ret = False
                                         ret = swDoc.Extension.SaveAs(CDName & Format(n1, "00") & "_" & OutFile, swSaveAsVersion_e.swSaveAsCurrentVersion, 0, expPDF, Errors, Warns)
                                         If ret Then
@@ -438,7 +438,7 @@ ERR_INPUT:          '異常終了処理
                     Dim stname As String
                     Dim CompFile As String
                     Dim OutFile As String
-                    Dim DestFile As String
+                    Dim TimeStamp As String
                     pos = InStrRev(CFName, ".")
                     'drawing title
                     stname = Left$(CFName, pos - 1)
@@ -446,8 +446,8 @@ ERR_INPUT:          '異常終了処理
                     ' copying a sheet paper size.
                     If Dstyle = ".tif" Or Dstyle = ".edrw" Then
                         ret = Ckit.swApplication.SetUserPreferenceIntegerValue(237, 2)
-                        DestFile = Format(Now, "yyyyMMdHHmmss")
-                        CompFile = stname & DestFile & Dstyle
+                        TimeStamp = Format(Now, "yyyyMMdHHmmss")
+                        CompFile = stname & TimeStamp & Dstyle
                         'TIF
                         OutFile = stname & Dstyle
                         ret = swDoc.SaveAs4(CDName & CompFile, swSaveAsVersion_e.swSaveAsCurrentVersion, swSaveAsOptions_e.swSaveAsOptions_Silent, Errors, Warns)

@@ -182,23 +182,23 @@ Partial Public Class MultiConvertForm
                 ''新規ファイルに書き込み
                 Dim sw As IO.StreamWriter
                 Try
-                    Dim i2 As Integer
+                    Dim i As Integer
                     ' UTF-8 without a byte order mark, matching the UTF-8 reader in Button6.
                     sw = New IO.StreamWriter(SaveFileDialog1.FileName, False, New System.Text.UTF8Encoding(False))
 
                     'ファイル名、フォルダ、サイズ、変換種類の順
-                    For i2 = 0 To ListView1.Items.Count - 1
+                    For i = 0 To ListView1.Items.Count - 1
                         ' Writes the five columns in the order Button6 reads them back, and
                         ' the result column is not saved. Each field is quoted so commas in
                         ' names survive ParseCsvLine.
-                        sw.WriteLine("""" & ListView1.Items(i2).Text & """,""" & ListView1.Items(i2).SubItems(1).Text &
-                                    """,""" & ListView1.Items(i2).SubItems(2).Text & """,""" & ListView1.Items(i2).SubItems(3).Text &
-                                     """,""" & ListView1.Items(i2).SubItems(4).Text & """")
+                        sw.WriteLine("""" & ListView1.Items(i).Text & """,""" & ListView1.Items(i).SubItems(1).Text &
+                                    """,""" & ListView1.Items(i).SubItems(2).Text & """,""" & ListView1.Items(i).SubItems(3).Text &
+                                     """,""" & ListView1.Items(i).SubItems(4).Text & """")
                     Next
                     sw.Close()
                     ''最後に使用したフォルダを保存
                     INISettings.WriteValueString(INISettings.INI_SetList_Section, INISettings.INI_SetList_Path, strPathName, My.Application.Info.DirectoryPath & "\" & INISettings.INI_FileName)
-                Catch ex2 As IO.IOException
+                Catch ex As IO.IOException
                     MsgBox("ファイルの保存に失敗しました。", MsgBoxStyle.Critical, "連続変換ツール")
                 End Try
             End If
@@ -229,7 +229,7 @@ Partial Public Class MultiConvertForm
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim strPathName As String
-        Dim strFileName As String
+        Dim strFolderPath As String
         Dim f As IO.FileInfo
         Dim n As Integer
         Dim dblFileSize As Double
@@ -259,7 +259,7 @@ Partial Public Class MultiConvertForm
             ''ファイル名が存在しない場合は終了
             If OpenFileDialog1.FileName <> "" Then
                 ' フォルダパス
-                strFileName = ""
+                strFolderPath = ""
                 For n = 0 To UBound(OpenFileDialog1.FileNames)
                     'ファイルのパス（配列に複数のパスが入る）
                     strPathName = OpenFileDialog1.FileNames(n)
@@ -270,7 +270,7 @@ Partial Public Class MultiConvertForm
                         Dim i As Integer
                         i = InStrRev(strPathName, IO.Path.DirectorySeparatorChar)
                         ' フォルダパス
-                        strFileName = Microsoft.VisualBasic.Left(strPathName, i - 1)
+                        strFolderPath = Microsoft.VisualBasic.Left(strPathName, i - 1)
                         'ファイル名
                         strConvertName = Microsoft.VisualBasic.Right(strPathName, Microsoft.VisualBasic.Len(strPathName) - i)
 
@@ -280,9 +280,9 @@ Partial Public Class MultiConvertForm
                         itmX = ListView1.Items.Add(strConvertName, 1)
 
                         If Not itmX.SubItems.Count > 1 Then
-                            itmX.SubItems.Insert(1, New ListViewItem.ListViewSubItem(Nothing, strFileName))
+                            itmX.SubItems.Insert(1, New ListViewItem.ListViewSubItem(Nothing, strFolderPath))
                         Else
-                            itmX.SubItems(1).Text = strFileName
+                            itmX.SubItems(1).Text = strFolderPath
                         End If
 
                         '-------------------
@@ -334,8 +334,8 @@ Partial Public Class MultiConvertForm
 
                 ' Holds the folder of the last accepted file. It stays "" and nothing is
                 ' written when no file passed the check.
-                If strFileName <> "" Then
-                    INISettings.WriteValueString(INISettings.INI_CvFile_Section, INISettings.INI_CvFile_Path, strFileName, My.Application.Info.DirectoryPath & "\" & INISettings.INI_FileName)
+                If strFolderPath <> "" Then
+                    INISettings.WriteValueString(INISettings.INI_CvFile_Section, INISettings.INI_CvFile_Path, strFolderPath, My.Application.Info.DirectoryPath & "\" & INISettings.INI_FileName)
                 End If
             End If
         End If
@@ -365,7 +365,7 @@ Partial Public Class MultiConvertForm
         Dim strFileSize As Double
         Dim strFolder As String
 
-        ' With On Error Resume Next, an error raised inside sFolderSearch2 or any of its
+        ' With On Error Resume Next, an error raised inside sFolderSearch or any of its
         ' recursive calls returns here and ends the whole search. Rows added before the error
         ' stay in the list.
         On Error Resume Next
@@ -390,7 +390,7 @@ Partial Public Class MultiConvertForm
 
             myFolder = fso.GetFolder(strFolder) 'FileSystemObjectを使って選択したフォルダを取得
             If Not myFolder Is Nothing Then
-                sFolderSearch2(myFolder)
+                sFolderSearch(myFolder)
             End If
 
         End If
@@ -402,10 +402,10 @@ Partial Public Class MultiConvertForm
     ''' Depth-first: the files of this folder are listed first, then each subfolder when SFCheck
     ''' is set. The parameter is a late-bound FileSystemObject folder.
     ''' </summary>
-    Private Sub sFolderSearch2(ByVal myFolder)
+    Private Sub sFolderSearch(ByVal myFolder)
         Dim subFolder
         Dim myItem
-        Dim strFileSize As Double
+        Dim dblFileSize As Double
 
         Dim strConvertName As String = ""
         Dim strConvertType As String = ""
@@ -432,11 +432,11 @@ Partial Public Class MultiConvertForm
                 End If
 
                 '-------------------
-                strFileSize = FileLen(strPathName) / 1024
+                dblFileSize = FileLen(strPathName) / 1024
                 If itmX.SubItems.Count > 2 Then
-                    itmX.SubItems(2).Text = FormatNumber(strFileSize, 0, TriState.False, TriState.False, TriState.True) & "　KB"
+                    itmX.SubItems(2).Text = FormatNumber(dblFileSize, 0, TriState.False, TriState.False, TriState.True) & "　KB"
                 Else
-                    itmX.SubItems.Insert(2, New ListViewItem.ListViewSubItem(Nothing, FormatNumber(strFileSize, 0, TriState.False, TriState.False, TriState.True) & "　KB"))
+                    itmX.SubItems.Insert(2, New ListViewItem.ListViewSubItem(Nothing, FormatNumber(dblFileSize, 0, TriState.False, TriState.False, TriState.True) & "　KB"))
                 End If
                 '-------------------
 
@@ -481,7 +481,7 @@ Partial Public Class MultiConvertForm
         If SFCheck Then
             If myFolder.SubFolders.Count > 0 Then
                 For Each subFolder In myFolder.SubFolders
-                    sFolderSearch2(subFolder)
+                    sFolderSearch(subFolder)
                 Next
             End If
         End If
@@ -517,7 +517,7 @@ Partial Public Class MultiConvertForm
         Handles ListView1.DragDrop
 
         Dim strPathName As String
-        Dim strFileName As String
+        Dim strFolderPath As String
         Dim f As IO.FileInfo
         Dim n As Integer
         Dim dblFileSize As Double
@@ -538,7 +538,7 @@ Partial Public Class MultiConvertForm
                 Dim i As Integer
                 i = InStrRev(strPathName, IO.Path.DirectorySeparatorChar)
                 ' フォルダパス
-                strFileName = Microsoft.VisualBasic.Left(strPathName, i - 1)
+                strFolderPath = Microsoft.VisualBasic.Left(strPathName, i - 1)
 
                 ''ファイル名
                 strConvertName = Microsoft.VisualBasic.Right(strPathName, Microsoft.VisualBasic.Len(strPathName) - i)
@@ -549,9 +549,9 @@ Partial Public Class MultiConvertForm
                 itmX = ListView1.Items.Add(strConvertName, 1)
 
                 If Not itmX.SubItems.Count > 1 Then
-                    itmX.SubItems.Insert(1, New ListViewItem.ListViewSubItem(Nothing, strFileName))
+                    itmX.SubItems.Insert(1, New ListViewItem.ListViewSubItem(Nothing, strFolderPath))
                 Else
-                    itmX.SubItems(1).Text = strFileName
+                    itmX.SubItems(1).Text = strFolderPath
                 End If
 
                 '-------------------
