@@ -384,7 +384,6 @@ ERR_INPUT:          '異常終了処理
         ' There is no error handler here, so runtime errors reach the caller.
         Dim iRetVal As Integer
         Dim wrErr As String = ""
-        Dim swApi(0) As String
         Dim Errors As Integer
         Dim Warns As Integer
         Dim ret As Boolean

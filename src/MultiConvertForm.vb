@@ -5,10 +5,8 @@ Imports System.Runtime.InteropServices
 Imports System.ComponentModel
 
 Partial Public Class MultiConvertForm
-    Private FS As Object
     ''チェック処理用変数============================
     Private SFCheck As Boolean
-    Private OverWrite As Boolean
 
     ''' <summary>
     ''' Index of the default drawing entry in INISettings.ChangeType. Rows use index 0 for
@@ -216,10 +214,6 @@ Partial Public Class MultiConvertForm
         ' kept.
         Do While i <= ListView1.Items.Count - 1
             If (ListView1.Items(i).Selected) Then
-
-                Dim itmX As ListViewItem = ListView1.Items(i)
-                Dim strText As String = itmX.Text
-
                 ListView1.Items.RemoveAt(i)
             Else
                 i = i + 1
@@ -230,12 +224,10 @@ Partial Public Class MultiConvertForm
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim strPathName As String
         Dim strFolderPath As String
-        Dim f As IO.FileInfo
         Dim n As Integer
         Dim dblFileSize As Double
 
         Dim strConvertName As String = ""
-        Dim strConvertType As String = ""
 
         ListView1.Sorting = SortOrder.None
         OpenFileDialog1.Filter = "SolidWorksファイル(*.sldprt,*.sldasm,*.slddrw)|*.sldprt;*.sldasm;*.slddrw"
@@ -362,7 +354,6 @@ Partial Public Class MultiConvertForm
 
         Dim fso As Object
         Dim myFolder As Object
-        Dim strFileSize As Double
         Dim strFolder As String
 
         ' With On Error Resume Next, an error raised inside sFolderSearch or any of its
@@ -406,9 +397,6 @@ Partial Public Class MultiConvertForm
         Dim subFolder
         Dim myItem
         Dim dblFileSize As Double
-
-        Dim strConvertName As String = ""
-        Dim strConvertType As String = ""
 
         '上位フォルダのファイルデータを取得
         For Each myItem In myFolder.Files
@@ -518,13 +506,11 @@ Partial Public Class MultiConvertForm
 
         Dim strPathName As String
         Dim strFolderPath As String
-        Dim f As IO.FileInfo
         Dim n As Integer
         Dim dblFileSize As Double
         Dim s As String()
 
         Dim strConvertName As String = ""
-        Dim strConvertType As String = ""
 
         'ドロップされたすべてのファイル名を取得
         s = CType(e.Data.GetData(DataFormats.FileDrop, False), String())
@@ -650,11 +636,6 @@ Partial Public Class MultiConvertForm
         ' fncCheckOpenFile shows the names itself.
         If fncCheckOpenFile() = False Then Exit Sub
 
-        Dim sldPRTX As String
-        Dim sldDRWX As String
-
-        Dim strFolderPath As String
-        Dim strFileName As String
         Dim strConvertFileName As String
 
         Dim i As Integer
@@ -665,25 +646,13 @@ Partial Public Class MultiConvertForm
         Dim StrFilefull As String       '図面の完全パス名
         Dim ErrMsgBack As String        'エラーメッセージ(戻り)
 
-        Dim TotalCount As Integer
-
-        Dim modDoc As ModelDoc2
-
         Dim NGCheck As Boolean
         Dim StartTime As Date
 
-        Dim strChkStyle As String
-
         ''LCチェック
         Dim TmpSldName As String
-        Dim tmppath As String
-        Dim DelSld As String
-
-        TotalCount = ListView1.Items.Count - 1
 
         TmpSldName = ""
-        tmppath = ""
-        DelSld = ""
 
         'フォルダ内、ファイルの存在を確認
         For i = 0 To ListView1.Items.Count - 1
@@ -807,7 +776,6 @@ Partial Public Class MultiConvertForm
                                  "", "", 5)
         End If
         T_Msg.Visible = False
-        FS = Nothing
 
         Exit Sub
 
@@ -824,8 +792,6 @@ Graceful_exit:
         ' FileClose with no arguments closes every file opened with FileOpen, including the
         ' log under ConvertFile.FileNo.
         FileClose()
-
-        FS = Nothing
 
         T_Msg.Visible = False
 
@@ -954,7 +920,6 @@ Graceful_exit:
     '変換先に同名ファイルが存在するか確認する
     Public Function FileCheck(ByVal fileName As String, ByVal ChkStyle As String, ByVal strFolderPath As String) As Boolean
         Dim strFolder As String = strFolderPath
-        Dim strName As String = fileName
         If Microsoft.VisualBasic.Right(strFolder, 1) = "\" Then
             Microsoft.VisualBasic.Left(strFolder, Len(strFolder) - 1)
         Else
@@ -963,8 +928,8 @@ Graceful_exit:
         Dim strBaseName As String
         ' fileName must contain a dot; with none, nPos is 0 and Left with length -1 raises an
         ' error. Example: "bracket.slddrw" with ".dxf" looks for "<folder>\bracket.dxf".
-        Dim nPos As Integer = InStrRev(strName, ".")
-        strBaseName = Microsoft.VisualBasic.Left(strName, nPos - 1)
+        Dim nPos As Integer = InStrRev(fileName, ".")
+        strBaseName = Microsoft.VisualBasic.Left(fileName, nPos - 1)
         If Dir(strFolder & strBaseName & ChkStyle, FileAttribute.Normal) <> "" Then
             ' One Yes answer covers every row, and no further overwrite prompt follows in this
             ' run.
