@@ -337,11 +337,11 @@ Partial Public Class MultiConvertForm
         If UCase$(System.IO.Path.GetExtension(name)) = ".SLDDRW" Then
             ' The extension is compared in upper case, so ".SldPrt" passes too. Names starting
             ' with "~$" are rejected.
-            NameIsForSolidWorksFile = If(Microsoft.VisualBasic.Left(name, 2) <> "~$", True, False)
+            NameIsForSolidWorksFile = Microsoft.VisualBasic.Left(name, 2) <> "~$"
         ElseIf UCase$(System.IO.Path.GetExtension(name)) = ".SLDASM" Then
-            NameIsForSolidWorksFile = If(Microsoft.VisualBasic.Left(name, 2) <> "~$", True, False)
+            NameIsForSolidWorksFile = Microsoft.VisualBasic.Left(name, 2) <> "~$"
         ElseIf UCase$(System.IO.Path.GetExtension(name)) = ".SLDPRT" Then
-            NameIsForSolidWorksFile = If(Microsoft.VisualBasic.Left(name, 2) <> "~$", True, False)
+            NameIsForSolidWorksFile = Microsoft.VisualBasic.Left(name, 2) <> "~$"
         Else
             NameIsForSolidWorksFile = False
         End If
