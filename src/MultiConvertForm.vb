@@ -7,6 +7,7 @@ Imports System.ComponentModel
 Partial Public Class MultiConvertForm
     ''チェック処理用変数============================
     Private SFCheck As Boolean
+    Private OverWrite As Boolean
 
     ''' <summary>
     ''' Index of the default drawing entry in INISettings.ChangeType. Rows use index 0 for
@@ -653,6 +654,7 @@ Partial Public Class MultiConvertForm
         Dim TmpSldName As String
 
         TmpSldName = ""
+        OverWrite = False
 
         'フォルダ内、ファイルの存在を確認
         For i = 0 To ListView1.Items.Count - 1
@@ -667,9 +669,7 @@ Partial Public Class MultiConvertForm
                 Exit Sub
             End If
             ' Rows are checked until the first same-name output, whose Yes covers the rest.
-            If Dir(strFol & "\" & Microsoft.VisualBasic.Left(TmpSldName, InStrRev(TmpSldName, ".") - 1) & strConvertFileName, FileAttribute.Normal) <> "" Then
-                Exit For
-            End If
+            If OverWrite Then Exit For
         Next
         ''前回の変換結果をクリア
         For i = 0 To ListView1.Items.Count - 1
@@ -935,6 +935,7 @@ Graceful_exit:
             ' run.
             Dim result As DialogResult = MessageBox.Show("変換先に同名ファイルが存在します。全て上書きしますか？", "連続変換ツール", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
             If result = DialogResult.Yes Then
+                OverWrite = True
                 Return True
             End If
             If result = DialogResult.No Then
